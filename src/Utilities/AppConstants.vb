@@ -12,5 +12,17 @@ Public Module AppConstants
         Dim encodedMessage = Uri.EscapeDataString(WHATSAPP_DEFAULT_MESSAGE)
         Return $"https://wa.me/{WHATSAPP_NUMBER}?text={encodedMessage}"
     End Function
+
+    ' Server addresses; the environment variables GXTRACTOR_LICENSE_URL and GXTRACTOR_MAPS_URL replace them
+    Public Const LICENSE_SERVER_URL As String = "https://licence.example.com/api/validate" ' Change this to your licence server
+    Public Const MAPS_URL As String = "https://www.google.com/maps"
+
+    Public Function GetLicenseServerUrl() As String
+        Return If(Environment.GetEnvironmentVariable("GXTRACTOR_LICENSE_URL"), LICENSE_SERVER_URL)
+    End Function
+
+    Public Function GetMapsUrl() As String
+        Return If(Environment.GetEnvironmentVariable("GXTRACTOR_MAPS_URL"), MAPS_URL)
+    End Function
 End Module
 End Namespace
