@@ -12,6 +12,8 @@ Namespace Services
 ''' website for the email. Only the fields that SelectedFields asks for are read.
 ''' </summary>
 Public Class GoogleMapsScraper
+    Private Const FeedLinks As String = "div[role='feed'] a.hfpxzc"
+
     Public Shared Function Scrape(settings As SearchSettings, onListing As Action(Of BusinessListing)) As List(Of BusinessListing)
         Dim fields = settings.SelectedFields
         Dim delay = If(settings.Speed = ScrapingSpeed.Custom, settings.CustomDelayMs, CInt(settings.Speed))
@@ -25,13 +27,13 @@ Public Class GoogleMapsScraper
         Using driver As New ChromeDriver(options)
             driver.Navigate().GoToUrl($"{GetMapsUrl()}/search/{Uri.EscapeDataString(query)}")
             Thread.Sleep(delay)
-            Dim links = driver.FindElements(By.CssSelector("div[role='feed'] a.hfpxzc"))
+            Dim links = driver.FindElements(By.CssSelector(FeedLinks))
             Dim lastCount = -1
             While links.Count < settings.MaxResults AndAlso links.Count <> lastCount
                 lastCount = links.Count
                 driver.ExecuteScript("var feed = document.querySelector(""div[role='feed']""); if (feed) feed.scrollTop = feed.scrollHeight;")
                 Thread.Sleep(delay)
-                links = driver.FindElements(By.CssSelector("div[role='feed'] a.hfpxzc"))
+                links = driver.FindElements(By.CssSelector(FeedLinks))
             End While
 
             For Each url In links.Take(settings.MaxResults).Select(Function(a) a.GetAttribute("href")).ToList()
