@@ -25,9 +25,9 @@ Public Class FrmMain
     ' One check box a ScrapeFieldOptions property; each holds its property in Tag
     Private ReadOnly fieldChecks As New List(Of CheckBox)
     Private ReadOnly btnStart As New Button With {.Text = "Start", .AutoSize = True}
-    Private ReadOnly lblCount As New Label With {.Text = "0 listings", .AutoSize = True, .Margin = New Padding(3, 8, 0, 0)}
+    Private ReadOnly lblCount As Label = Caption("0 listings")
     Private ReadOnly txtLicenseKey As New TextBox With {.Width = 220}
-    Private ReadOnly lblLicense As New Label With {.AutoSize = True, .Margin = New Padding(3, 8, 0, 0)}
+    Private ReadOnly lblLicense As Label = Caption("")
     Private ReadOnly txtHardwareId As New TextBox With {.ReadOnly = True, .Width = 140, .Text = HardwareInfo.GetHardwareId()}
     Private ReadOnly listings As New BindingList(Of BusinessListing)
 
